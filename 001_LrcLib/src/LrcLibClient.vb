@@ -15,6 +15,15 @@ Public Class LrcLibClient
     Private Const USER_AGENT As String = "LrcMaker/1.0 (https://lrcmaker.example/LrcMaker)"
 
     ''' <summary>
+    ''' The service's address; the environment variable LRCLIB_API_BASE, when set, replaces it,
+    ''' for instance with a stand-in server on this machine.
+    ''' </summary>
+    Private Shared Function ApiBase() As String
+        Dim sBase As String = Environment.GetEnvironmentVariable("LRCLIB_API_BASE")
+        Return If(String.IsNullOrEmpty(sBase), API_BASE, sBase.TrimEnd("/"c))
+    End Function
+
+    ''' <summary>
     ''' Search for lyrics on LrcLib
     ''' </summary>
     ''' <param name="title">Track title</param>
@@ -27,7 +36,7 @@ Public Class LrcLibClient
         Try
             ' Build URL with query parameters
             Dim urlBuilder As New StringBuilder()
-            urlBuilder.Append($"{API_BASE}/api/search?")
+            urlBuilder.Append($"{ApiBase()}/api/search?")
             ' Nothing becomes an empty parameter, because Uri.EscapeDataString throws on
             ' Nothing. Escaping keeps characters like "&" or spaces in a title from breaking
             ' the query.

@@ -93,7 +93,7 @@ Public Class EnhancedLrcWriter
         End Try
     End Sub
 
-    Private Shared Function FormatTime(ByVal timeMs As Long) As String
+    Friend Shared Function FormatTime(ByVal timeMs As Long) As String
         ' Format time in mm:ss.xx format where xx is 0.01 second precision
 
         Dim ts As TimeSpan = New TimeSpan(0, 0, 0, 0, CInt(timeMs))

@@ -225,7 +225,7 @@ Partial Public Class frmMain
 	End Sub
 
 	Private Sub trackProgress_Scroll(sender As System.Object, e As System.EventArgs) Handles trackProgress.Scroll
-
+		DoMediaJumpTo(CLng(trackProgress.Value) * 1000)
 	End Sub
 
 	Private Sub trackProgress_Click(sender As System.Object, e As System.EventArgs) Handles trackProgress.Click
@@ -332,20 +332,20 @@ Partial Public Class frmMain
 		End If
 	End Sub
 
-	Private Sub mnuEditCopy_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub mnuEditCopy_Click(sender As System.Object, e As System.EventArgs) Handles mnuEditCopy.Click
 		DoLyricsCopy()
 	End Sub
 
-	Private Sub mnuEditDelete_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub mnuEditDelete_Click(sender As System.Object, e As System.EventArgs) Handles mnuEditDelete.Click
 		DoLyricsDelete()
 	End Sub
 
-	Private Sub mnuEditMergePrev_Click(sender As System.Object, e As System.EventArgs)
-		DoLyricsMergeNext()
+	Private Sub mnuEditMergePrev_Click(sender As System.Object, e As System.EventArgs) Handles mnuEditMergePrev.Click
+		DoLyricsMergePrevious()
 	End Sub
 
-	Private Sub mnuEditMergeNext_Click(sender As System.Object, e As System.EventArgs)
-		DoLyricsMergePrevious()
+	Private Sub mnuEditMergeNext_Click(sender As System.Object, e As System.EventArgs) Handles mnuEditMergeNext.Click
+		DoLyricsMergeNext()
 	End Sub
 
 	Private Sub cmLyricsCopy_Click(sender As System.Object, e As System.EventArgs) Handles cmLyricsCopy.Click
@@ -364,7 +364,7 @@ Partial Public Class frmMain
 	Private Sub cmLyricsAdd_Click(sender As System.Object, e As System.EventArgs) Handles cmLyricsAdd.Click
 		DoLyricsAdd()
 	End Sub
-	Private Sub DoLyricsAdd()
+	Private Sub DoLyricsAdd(Optional sText As String = "")
 		'New lyric line is created AFTER the selected row, if there are no selected rows, it will be created BELOW the last line.
 		Dim iRowIndex As Integer = iGridLyrics.Rows.Count
 		If Not IsNothing(iGridLyrics.CurRow) Then
@@ -399,7 +399,7 @@ Partial Public Class frmMain
 		myRow.Cells("time").Value = FormatLrcTime(iStart)
 		myRow.Cells("FormattedEndTime").Value = FormatLrcTime(iEnd)
 		myRow.Cells("FormattedDuration").Value = (iDuration / 1000).ToString("0.000")
-		myRow.Cells("text").Value = ""
+		myRow.Cells("text").Value = sText
 		myRow.Cells("starttime").Value = iStart
 		myRow.Cells("endtime").Value = iEnd
 		myRow.Cells("duration").Value = iDuration
@@ -417,7 +417,7 @@ Partial Public Class frmMain
 		myNewListItem._Index = iRowIndex + 1
 		myNewListItem.StartTimeMs = iStart
 		myNewListItem.EndTimeMs = iEnd
-		myNewListItem._Text = ""
+		myNewListItem._Text = sText
 		' The catalog is assumed to be in the same order as the grid. An insert position past its
 		' end falls back to Add.
 		If iRowIndex <= _LyricsCatalog.Items.Count Then
@@ -590,21 +590,22 @@ Partial Public Class frmMain
 	Private Sub DoLyricsMergeNext()
 		If iGridLyrics.Rows.Count < 2 Then Exit Sub
 		If IsNothing(iGridLyrics.CurRow) Then Exit Sub
-
-
+		If iGridLyrics.CurRow.Index + 1 >= iGridLyrics.Rows.Count Then Exit Sub
+		DoLyricsMergeRows(iGridLyrics.CurRow.Index)
 	End Sub
 
 	Private Sub DoLyricsMergePrevious()
 		If iGridLyrics.Rows.Count < 2 Then Exit Sub
 		If IsNothing(iGridLyrics.CurRow) Then Exit Sub
-
+		If iGridLyrics.CurRow.Index = 0 Then Exit Sub
+		DoLyricsMergeRows(iGridLyrics.CurRow.Index - 1)
 	End Sub
 
 	' ----------------------------------------------------------------------
 	'   SYNC FOLDER SERVICES
 	' ----------------------------------------------------------------------
 
-	Private Sub mnuSyncAdjustTimes_Click(sender As System.Object, e As System.EventArgs)
+	Private Sub mnuSyncAdjustTimes_Click(sender As System.Object, e As System.EventArgs) Handles mnuSyncAdjustTimes.Click
 
 		Using myDialog As New frmAdjustTimes
 			' The dialog calls OnAdjustTimes back and is told whether any rows are selected.

@@ -12,7 +12,7 @@ Partial Public Class frmMain
     Private WithEvents mnuRawPastePlain As System.Windows.Forms.ToolStripMenuItem
 
     ' Handle in-place word timestamp edits from iGridWords
-    Private Sub iGridWords_AfterCommitEdit(sender As Object, e As TenTec.Windows.iGridLib.iGAfterCommitEditEventArgs)
+    Private Sub iGridWords_AfterCommitEdit(sender As Object, e As TenTec.Windows.iGridLib.iGAfterCommitEditEventArgs) Handles iGridWords.AfterCommitEdit
         Dim r As TenTec.Windows.iGridLib.iGRow = iGridWords.Rows(e.RowIndex)
         Dim ck As String = iGridWords.Cols(e.ColIndex).Key
 
@@ -344,30 +344,7 @@ Partial Public Class frmMain
             Dim lf As New lrcFile(tempPath)
             lf.ParseFile()
 
-            _LyricsCatalog = lf.LyricsEventCatalog
-            ' Imported LRC has line timing only, so word timestamps and the words grid are reset
-            ' and line input is shown.
-            _WordTimestamps.Clear()
-            _IsEnhancedMode = False
-            iGridWords.Visible = False
-            pnlInput.Visible = True
-            ultraTabs4.Tabs(0).Text = "Lyrics - LRC"
-
-            iGridLyrics.Rows.Clear()
-            For Each li As SubtitleListitem In _LyricsCatalog.Items
-                Dim r As TenTec.Windows.iGridLib.iGRow = iGridLyrics.Rows.Add()
-                r.Cells("Index").Value = li._Index
-                r.Cells("timeMS").Value = li.StartTimeMs
-                r.Cells("time").Value = modCommon.FormatLrcTime(CInt(li.StartTimeMs))
-                r.Cells("FormattedEndTime").Value = modCommon.FormatLrcTime(CInt(li.EndTimeMs))
-                ' Example: 2345 ms gives "2.345".
-                r.Cells("FormattedDuration").Value = (li._TotalMilliseconds / 1000.0).ToString("0.000")
-                r.Cells("text").Value = li._Text
-                r.Cells("starttime").Value = li.StartTimeMs
-                r.Cells("endtime").Value = li.EndTimeMs
-                r.Cells("duration").Value = li._TotalMilliseconds
-            Next
-            iGridLyrics.Cols("time").AutoWidth()
+            DoShowCatalog(lf.LyricsEventCatalog)
 
             ' Imported lyrics are not yet saved, so the file is marked as needing a save.
             bDirtyFile = True
@@ -387,36 +364,66 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuOnlineGenerate_Click(sender As Object, e As EventArgs)
+    ''' <summary>
+    ''' Shows a parsed catalog as the lyrics, in standard LRC mode.
+    ''' </summary>
+    Private Sub DoShowCatalog(myCatalog As SubtitleCatalog)
+        _LyricsCatalog = myCatalog
+        ' Imported LRC has line timing only, so word timestamps and the words grid are reset
+        ' and line input is shown.
+        _WordTimestamps.Clear()
+        _IsEnhancedMode = False
+        iGridWords.Visible = False
+        pnlInput.Visible = True
+        ultraTabs4.Tabs(0).Text = "Lyrics - LRC"
+
+        iGridLyrics.Rows.Clear()
+        For Each li As SubtitleListitem In _LyricsCatalog.Items
+            Dim r As TenTec.Windows.iGridLib.iGRow = iGridLyrics.Rows.Add()
+            r.Cells("Index").Value = li._Index
+            r.Cells("timeMS").Value = li.StartTimeMs
+            r.Cells("time").Value = modCommon.FormatLrcTime(CInt(li.StartTimeMs))
+            r.Cells("FormattedEndTime").Value = modCommon.FormatLrcTime(CInt(li.EndTimeMs))
+            ' Example: 2345 ms gives "2.345".
+            r.Cells("FormattedDuration").Value = (li._TotalMilliseconds / 1000.0).ToString("0.000")
+            r.Cells("text").Value = li._Text
+            r.Cells("starttime").Value = li.StartTimeMs
+            r.Cells("endtime").Value = li.EndTimeMs
+            r.Cells("duration").Value = li._TotalMilliseconds
+        Next
+        iGridLyrics.Cols("time").AutoWidth()
+    End Sub
+
+    Private Sub mnuOnlineGenerate_Click(sender As Object, e As EventArgs) Handles mnuOnlineGenerate.Click
         Using f As New frmOnlineGenerate()
             f.ShowDialog(Me)
         End Using
     End Sub
 
-    Private Sub mnuOnlineSubtitle_Click(sender As Object, e As EventArgs)
+    Private Sub mnuOnlineSubtitle_Click(sender As Object, e As EventArgs) Handles mnuOnlineSubtitle.Click
         Using f As New frmOnlineSubtitle()
             f.ShowDialog(Me)
         End Using
     End Sub
 
-    Private Sub ctxRaw_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub ctxRaw_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ctxRaw.Opening
         ' Both paste items are disabled when the clipboard holds no text.
         Dim hasClip = Clipboard.ContainsText()
         mnuRawPaste.Enabled = hasClip
         mnuRawPastePlain.Enabled = hasClip
     End Sub
 
-    Private Sub mnuRawPaste_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRawPaste_Click(sender As Object, e As EventArgs) Handles mnuRawPaste.Click
         If Clipboard.ContainsText() Then txtRaw.Paste()
     End Sub
 
-    Private Sub mnuRawPastePlain_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRawPastePlain_Click(sender As Object, e As EventArgs) Handles mnuRawPastePlain.Click
         ' Setting SelectedText inserts plain text and drops any rich formatting that Paste would
         ' bring in.
         If Clipboard.ContainsText() Then txtRaw.SelectedText = Clipboard.GetText()
     End Sub
 
-    Private Sub mnuRawClear_Click(sender As Object, e As EventArgs)
+    Private Sub mnuRawClear_Click(sender As Object, e As EventArgs) Handles mnuRawClear.Click
         txtRaw.Clear()
     End Sub
 

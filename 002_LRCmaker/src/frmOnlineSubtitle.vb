@@ -1,0 +1,5 @@
+''' <summary>
+''' The Online > Subtitle Edit dialog, in its plainest form.
+''' </summary>
+Public Class frmOnlineSubtitle
+End Class
