@@ -10,12 +10,19 @@ Imports System.Threading
 Friend Module UiHelpers
     Private Const ANY_INSTANCE As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
+    Private ReadOnly myPendingAnswers As New List(Of System.Windows.Forms.Timer)
+
     Public ReadOnly DataDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
 
     ''' <summary>
     ''' My.Application's start creates the main form; showing it runs its Load.
     ''' </summary>
     Public Function StartMainForm() As LRCmaker.frmMain
+        ' An answer left waiting by a failed test would act on this test's dialogs.
+        For Each myTimer In myPendingAnswers
+            myTimer.Dispose()
+        Next
+        myPendingAnswers.Clear()
         Dim myApp As Object = Activator.CreateInstance(GetType(LRCmaker.frmMain).Assembly.GetType("LRCmaker.My.MyApplication"))
         myApp.GetType().GetMethod("OnCreateMainForm", ANY_INSTANCE).Invoke(myApp, Nothing)
         Dim myForm = CType(myApp.GetType().GetProperty("MainForm", ANY_INSTANCE).GetValue(myApp), LRCmaker.frmMain)
@@ -29,6 +36,9 @@ Friend Module UiHelpers
         Do
             Dim f As FieldInfo = t.GetField(name, ANY_INSTANCE)
             If f IsNot Nothing Then Return f.GetValue(target)
+            ' A WithEvents field is a property over a hidden field.
+            Dim p As PropertyInfo = t.GetProperty(name, ANY_INSTANCE)
+            If p IsNot Nothing Then Return p.GetValue(target)
             t = t.BaseType
         Loop
     End Function
@@ -70,12 +80,12 @@ Friend Module UiHelpers
     ''' </summary>
     Public Sub WhenDialogShows(match As Func(Of Form, Boolean), answer As Action(Of Form))
         Dim myTimer As New System.Windows.Forms.Timer With {.Interval = 50}
+        myPendingAnswers.Add(myTimer)
         AddHandler myTimer.Tick,
             Sub()
                 For Each myForm As Form In Application.OpenForms
                     If myForm.Visible AndAlso Not TypeOf myForm Is LRCmaker.frmMain AndAlso match(myForm) Then
                         myTimer.Stop()
-                        myTimer.Dispose()
                         answer(myForm)
                         Exit For
                     End If
@@ -103,6 +113,34 @@ Friend Module UiHelpers
         Next
         Return Nothing
     End Function
+
+    Public ReadOnly SampleLrc As String = String.Join(vbLf, "[ti:Tone Test]", "[ar:Test Artist]", "[al:Test Album]", "[re:Someone]",
+        "[length:00:09]", "[00:00.50]first line", "[00:01.50]second line", "[00:03.00]third line")
+
+    ''' <summary>
+    ''' The program started and the sample lyrics opened as File > Open does, with the test MP3
+    ''' beside them when asked.
+    ''' </summary>
+    Public Function StartWithSample(withAudio As Boolean) As LRCmaker.frmMain
+        Dim myForm = StartMainForm()
+        CallPrivate(myForm, "DoOpenFile", MakeSongFiles(SampleLrc, withAudio))
+        Return myForm
+    End Function
+
+    Public Sub SelectRow(myGrid As TenTec.Windows.iGridLib.iGrid, index As Integer)
+        For Each r As TenTec.Windows.iGridLib.iGRow In myGrid.Rows
+            r.Selected = r.Index = index
+        Next
+        myGrid.CurRow = If(index < 0, Nothing, myGrid.Rows(index))
+    End Sub
+
+    Public Function Cell(myGrid As TenTec.Windows.iGridLib.iGrid, row As Integer, key As String) As Object
+        Return myGrid.Rows(row).Cells(key).Value
+    End Function
+
+    Public Sub ClickLink(myLink As LinkLabel)
+        GetType(LinkLabel).GetMethod("OnLinkClicked", ANY_INSTANCE).Invoke(myLink, {New LinkLabelLinkClickedEventArgs(myLink.Links(0))})
+    End Sub
 
     ''' <summary>
     ''' A temporary folder holding an .lrc file of this text and, when asked, the test MP3 under
