@@ -96,7 +96,6 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub DoOpenFile(sTarget As String)
         Dim myPair As New clsPreviewFile(sTarget)
-        If myPair.LyricsPath = "" Then Exit Sub
         sSelectedTarget = sTarget
         sSelectedFile = myPair.LyricsPath
         If File.Exists(sSelectedFile) Then
@@ -117,12 +116,12 @@ Partial Public Class frmMain
     ''' Revert.
     ''' </summary>
     Private Sub DoLoadEditor()
-        Dim myLrc As New lrcFile(sSelectedFile)
-        myLrc.ParseFile()
-        If myLrc.LyricsEventCatalog Is Nothing Then
+        If Not File.Exists(sSelectedFile) Then
             AddHistory("Could not read " & sSelectedFile)
             Exit Sub
         End If
+        Dim myLrc As New lrcFile(sSelectedFile)
+        myLrc.ParseFile()
         DoShowCatalog(myLrc.LyricsEventCatalog)
         With myTimeline
             .ClearMeta()

@@ -49,7 +49,7 @@ Public Class Player
             If value = _Paused Then Exit Property
             _BaseMs = Position.TotalMilliseconds
             _Paused = value
-            If value Then _Clock.Reset() Else _Clock.Restart()
+            If value OrElse Not _Playing Then _Clock.Reset() Else _Clock.Restart()
         End Set
     End Property
 

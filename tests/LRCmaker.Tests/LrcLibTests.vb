@@ -42,13 +42,14 @@ Public Class LrcLibTests
 
     <Fact>
     Public Sub OnlineMenuSearchLoadsThePickedLyrics()
-        Using myForm = StartMainForm()
+        Using myForm = StartWithSample(True)
             Dim myItem = myForm.ToolStripMenuItem1.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(i) TypeOf i.Tag Is LRCmaker.ILrcSearchPlugin)
             Dim sStatus As New List(Of String)
             Dim Pick = Sub(title As String)
                            WhenDialogShows(Function(f) f.Name = "frmLrcLibSearch",
                                Sub(f)
                                    Dim mySearch As Button = FindButton(f, "Search")
+                                   sStatus.Add(f.Controls("txtTitle").Text & "|" & f.Controls("txtArtist").Text)
                                    f.Controls("txtArtist").Text = ""
                                    f.Controls("txtAlbum").Text = ""
                                    For Each sTry In {"", "zzz", title}
@@ -63,9 +64,11 @@ Public Class LrcLibTests
                        End Sub
 
             Pick("Juniper")
-            Assert.StartsWith("LrcLib API error:", sStatus(0))
-            Assert.Equal("No lyrics found.", sStatus(1))
+            Assert.Equal("Tone Test|Test Artist", sStatus(0))
+            Assert.StartsWith("LrcLib API error:", sStatus(1))
+            Assert.Equal("No lyrics found.", sStatus(2))
             Assert.Equal(4, myForm.iGridLyrics.Rows.Count)
+            Assert.True(myForm.bDirtyFile)
             Assert.Equal("Paper lanterns drifting past the corner store", Cell(myForm.iGridLyrics, 0, "text"))
             Assert.Equal("Paper Lanterns Over Juniper Street", myForm.lblMetaInfo.Text)
 
