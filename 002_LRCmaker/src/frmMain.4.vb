@@ -73,6 +73,14 @@ Partial Public Class frmMain
         DoMediaClose()
         sSelectedFile = ""
         sSelectedTarget = ""
+        DoClearEditor()
+        AddHistory("New lyrics file")
+    End Sub
+
+    ''' <summary>
+    ''' An empty editor: no lines, word timings or metadata, and nothing to save.
+    ''' </summary>
+    Private Sub DoClearEditor()
         DoShowCatalog(New SubtitleCatalog)
         myTimeline.ClearMeta()
         UpdateMetaLabel("", "", "")
@@ -80,7 +88,6 @@ Partial Public Class frmMain
         bDirtyFile = False
         Me.Text = MyCaption()
         SyncWaveformLyrics()
-        AddHistory("New lyrics file")
     End Sub
 
     Private Sub mnuFileOpen_Click(sender As Object, e As EventArgs) Handles mnuFileOpen.Click
@@ -101,11 +108,7 @@ Partial Public Class frmMain
         If File.Exists(sSelectedFile) Then
             DoLoadEditor()
         Else
-            DoShowCatalog(New SubtitleCatalog)
-            myTimeline.ClearMeta()
-            UpdateMetaLabel("", "", "")
-            bDirtyFile = False
-            Me.Text = MyCaption()
+            DoClearEditor()
         End If
         DoMediaClose()
         If File.Exists(myPair.AudioPath) Then DoOpenMedia(myPair.AudioPath)
