@@ -45,6 +45,7 @@ Partial Public Class frmMain
                         If lyricRow IsNot Nothing Then
                             lyricRow.Cells("starttime").Value = newTimeMS
                             lyricRow.Cells("time").Value = modCommon.FormatLrcTime(newTimeMS)
+                            If lineIdx0 < _LyricsCatalog.Items.Count Then _LyricsCatalog.Items(lineIdx0).StartTimeMs = newTimeMS
                             ' The input box is refreshed only when the edited line is the current
                             ' row, so it never shows another line's time.
                             If iGridLyrics.CurRow IsNot Nothing AndAlso iGridLyrics.CurRow.Index = lyricRow.Index Then
@@ -53,6 +54,7 @@ Partial Public Class frmMain
                         End If
                         ' The cell is rewritten in canonical LRC form. A time of 0 shows as blank.
                         r.Cells(e.ColIndex).Value = If(newTimeMS > 0, modCommon.FormatLrcTime(newTimeMS), "")
+                        SyncWaveformLyrics()
                         bDirtyFile = True
                         Me.Text = MyCaption()
                         Exit Sub
@@ -67,11 +69,13 @@ Partial Public Class frmMain
                         Next
                         If lyricRow IsNot Nothing Then
                             lyricRow.Cells("endtime").Value = newEndTime
+                            If lineIdx0 < _LyricsCatalog.Items.Count Then _LyricsCatalog.Items(lineIdx0).EndTimeMs = newEndTime
                             If iGridLyrics.CurRow IsNot Nothing AndAlso iGridLyrics.CurRow.Index = lyricRow.Index Then
                                 txtTimeEnd.Text = If(newEndTime > 0, modCommon.FormatLrcTime(newEndTime), "")
                             End If
                         End If
                         r.Cells(e.ColIndex).Value = If(newEndTime > 0, modCommon.FormatLrcTime(newEndTime), "")
+                        SyncWaveformLyrics()
                         bDirtyFile = True
                         Me.Text = MyCaption()
                         Exit Sub
@@ -109,6 +113,8 @@ Partial Public Class frmMain
                                     ' The last word's end is also the line's end, so the lyrics
                                     ' row is kept in step.
                                     lyricRow.Cells("endtime").Value = newEndTime
+                                    If lineIdx0 < _LyricsCatalog.Items.Count Then _LyricsCatalog.Items(lineIdx0).EndTimeMs = newEndTime
+                                    SyncWaveformLyrics()
                                     If iGridLyrics.CurRow IsNot Nothing AndAlso iGridLyrics.CurRow.Index = lyricRow.Index Then
                                         txtTimeEnd.Text = modCommon.FormatLrcTime(newEndTime)
                                     End If

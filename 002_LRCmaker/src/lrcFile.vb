@@ -164,9 +164,10 @@ Public Class lrcFile
                             ms *= 10                 '2017.3.21(v2.1.5)
                         End If
                         Dim matchTime As String = matchSync.Groups(1).ToString
-                        ' Prefixing hours makes TimeSpan read mm:ss.ff, e.g. "01:23.45" becomes
-                        ' "00:01:23.45", 83450 ms; a tag without a fraction gets ".00".
-                        Dim divnTime = "00:" & matchTime
+                        ' Splitting hours off the minutes makes TimeSpan read mm:ss.ff, also past an
+                        ' hour, e.g. "61:10.80" becomes "1:1:10.80", 3670800 ms; a tag without a
+                        ' fraction gets ".00".
+                        Dim divnTime = (mn \ 60) & ":" & (mn Mod 60) & matchTime.Substring(matchTime.IndexOf(":"c))
                         If (timeStringComponents.Length = 2) Then
                             divnTime &= ".00"
                         End If

@@ -72,6 +72,10 @@ Public Class LrcLibTests
             Assert.Equal("Paper lanterns drifting past the corner store", Cell(myForm.iGridLyrics, 0, "text"))
             Assert.Equal("Paper Lanterns Over Juniper Street", myForm.lblMetaInfo.Text)
 
+            Pick("Long Quiet")
+            Assert.Equal(4, myForm.iGridLyrics.Rows.Count)
+            Assert.Equal(3670800, CInt(Cell(myForm.iGridLyrics, 3, "starttime")))
+
             Pick("Lighthouse")
             Assert.StartsWith("I wrote to the lighthouse every night", myForm.txtRaw.Text)
             Assert.Equal(4, myForm.iGridLyrics.Rows.Count)

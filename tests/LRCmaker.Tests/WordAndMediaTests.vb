@@ -29,6 +29,9 @@ Public Class WordAndMediaTests
             Assert.Equal(400, CInt(Cell(myForm.iGridLyrics, 0, "starttime")))
             Assert.Equal("00:00.40", myForm.txtTimeStart.Text)
             Assert.True(myForm.bDirtyFile)
+            Dim sOut As String = Path.Combine(Path.GetDirectoryName(myForm.sSelectedFile), "out.lrc")
+            CallPrivate(myForm, "DoSaveFile", sOut)
+            Assert.Contains(Environment.NewLine & "[00:00.40]<00:00.60>", File.ReadAllText(sOut))
         End Using
     End Sub
 
