@@ -72,6 +72,8 @@ Partial Public Class frmMain
 						iGridLyrics.CurRow = iGridLyrics.Rows(index)
 						iGridLyrics.Rows(index).EnsureVisible
 						iGridLyrics.Rows(index).Selected = True
+					Case False
+						iGridLyrics.Rows(index).Selected = False
 				End Select
 			End If
 		End If
@@ -102,7 +104,7 @@ Partial Public Class frmMain
 		If bAutoSync Then
 			'TURN OFF Current hot line
 			If _HotLine > -1 Then
-				ApplyRowStyle(_HotLine, True)
+				ApplyRowStyle(_HotLine, False)
 			End If
 			_hotLine = FindHotLyrics()
 		End If

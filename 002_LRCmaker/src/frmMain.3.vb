@@ -69,6 +69,9 @@ Partial Public Class frmMain
                         Next
                         If lyricRow IsNot Nothing Then
                             lyricRow.Cells("endtime").Value = newEndTime
+                            lyricRow.Cells("FormattedEndTime").Value = modCommon.FormatLrcTime(newEndTime)
+                            lyricRow.Cells("duration").Value = newEndTime - CInt(lyricRow.Cells("starttime").Value)
+                            lyricRow.Cells("FormattedDuration").Value = ((newEndTime - CInt(lyricRow.Cells("starttime").Value)) / 1000).ToString("0.000")
                             If lineIdx0 < _LyricsCatalog.Items.Count Then _LyricsCatalog.Items(lineIdx0).EndTimeMs = newEndTime
                             If iGridLyrics.CurRow IsNot Nothing AndAlso iGridLyrics.CurRow.Index = lyricRow.Index Then
                                 txtTimeEnd.Text = If(newEndTime > 0, modCommon.FormatLrcTime(newEndTime), "")
@@ -113,6 +116,9 @@ Partial Public Class frmMain
                                     ' The last word's end is also the line's end, so the lyrics
                                     ' row is kept in step.
                                     lyricRow.Cells("endtime").Value = newEndTime
+                                    lyricRow.Cells("FormattedEndTime").Value = modCommon.FormatLrcTime(newEndTime)
+                                    lyricRow.Cells("duration").Value = newEndTime - CInt(lyricRow.Cells("starttime").Value)
+                                    lyricRow.Cells("FormattedDuration").Value = ((newEndTime - CInt(lyricRow.Cells("starttime").Value)) / 1000).ToString("0.000")
                                     If lineIdx0 < _LyricsCatalog.Items.Count Then _LyricsCatalog.Items(lineIdx0).EndTimeMs = newEndTime
                                     SyncWaveformLyrics()
                                     If iGridLyrics.CurRow IsNot Nothing AndAlso iGridLyrics.CurRow.Index = lyricRow.Index Then
@@ -121,6 +127,8 @@ Partial Public Class frmMain
                                 End If
                             End If
                         End If
+                        ' The preview's highlight states are built again from the edited words.
+                        _EnhancedPreviewLineIndex = -1
                         bDirtyFile = True
                         Me.Text = MyCaption()
                     End If

@@ -231,8 +231,10 @@ Public Class lrcFile
             Next
             _Index = 0
             Dim eventsCount = LyricsEventCatalog.Items.Count
-            ' Items stay in file order, not time order; each gets a 1-based index and ends where
-            ' the next item starts.
+            ' Items are put in time order first, so each tag of a multi-tag line, e.g. a repeated
+            ' chorus, takes its own place; each gets a 1-based index and ends where the next item
+            ' starts.
+            LyricsEventCatalog.Items = LyricsEventCatalog.Items.OrderBy(Function(li) li.StartTimeMs).ToList()
             For i = 0 To eventsCount - 1
                 _Index += 1
                 LyricsEventCatalog.Items(i)._Index = Me._Index

@@ -127,18 +127,19 @@ Public Class lrcTimeline
             ' "[00:01.00][00:05.00]Hi" gives key 1.0 and text "[00:05.00]Hi".
             Dim match As Match = regexTime.Match(line)
 
-            ' "01:23.45" becomes "00:01:23.45", 83.45 seconds. A malformed tag makes
-            ' TimeSpan.Parse throw, and a repeated time makes Add throw; neither is caught here.
-            If match.Success Then
+            ' "01:23.45" becomes "00:01:23.45", 83.45 seconds. A malformed or empty tag is skipped,
+            ' and for a repeated time the first text wins, so the rest of the file still loads.
+            Dim tsEventTime As TimeSpan
+            If match.Success AndAlso TimeSpan.TryParse("00:" & match.Groups(1).Value, tsEventTime) Then
                 ' read time from match
                 Dim sEventTime As String = match.Groups.Item(1).ToString
                 ' convert from minutess and seconds to seconds only
 
-                Dim dEventTime As Double = TimeSpan.Parse("00:" & match.Groups(1).Value).TotalSeconds
+                Dim dEventTime As Double = tsEventTime.TotalSeconds
                 ' read text from match
                 Dim sEventValue As String = match.Groups(2).ToString
                 'add time, text to Dictionary
-                LyricsEvents.Add(dEventTime, sEventValue)
+                If Not LyricsEvents.ContainsKey(dEventTime) Then LyricsEvents.Add(dEventTime, sEventValue)
 
             End If
         End If

@@ -18,6 +18,12 @@ Public Class FileTests
             Assert.InRange(myForm.iMediaDuration, 5500, 6500)
             Assert.Equal(sLrc, myForm.sSelectedFile)
             Assert.Equal("LrcMaker - song.lrc", myForm.Text)
+
+            ' A line with two tags, such as a repeated chorus, takes both of its places in time.
+            CallPrivate(myForm, "DoOpenFile", MakeSongFiles(Lines("[00:01.00][00:05.00]chorus", "[00:03.00]verse"), False))
+            Assert.Equal("verse", Cell(myForm.iGridLyrics, 1, "text"))
+            Assert.Equal("00:03.00", Cell(myForm.iGridLyrics, 0, "FormattedEndTime"))
+            Assert.Equal("00:05.00", Cell(myForm.iGridLyrics, 1, "FormattedEndTime"))
         End Using
     End Sub
 
