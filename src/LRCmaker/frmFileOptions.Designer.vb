@@ -28,13 +28,13 @@ Partial Class frmFileOptions
         Me.btOK = New System.Windows.Forms.Button()
         Me.Panel1 = New System.Windows.Forms.FlowLayoutPanel()
         Me.lblLength = New System.Windows.Forms.Label()
-        Me.RadioButton7 = New System.Windows.Forms.RadioButton()
-        Me.RadioButton5 = New System.Windows.Forms.RadioButton()
-        Me.RadioButton6 = New System.Windows.Forms.RadioButton()
+        Me.rbLengthCorrect = New System.Windows.Forms.RadioButton()
+        Me.rbLengthFill = New System.Windows.Forms.RadioButton()
+        Me.rbLengthKeep = New System.Windows.Forms.RadioButton()
         Me.lblOffset = New System.Windows.Forms.Label()
         Me.Panel3 = New System.Windows.Forms.FlowLayoutPanel()
-        Me.RadioButton2 = New System.Windows.Forms.RadioButton()
-        Me.RadioButton1 = New System.Windows.Forms.RadioButton()
+        Me.rbEditorKeep = New System.Windows.Forms.RadioButton()
+        Me.rbEditorLrcMaker = New System.Windows.Forms.RadioButton()
         Me.lblEditor = New System.Windows.Forms.Label()
         Me.flpMain = New System.Windows.Forms.FlowLayoutPanel()
         Me.flpButtons = New System.Windows.Forms.FlowLayoutPanel()
@@ -81,9 +81,9 @@ Partial Class frmFileOptions
         Me.Panel1.AutoSize = True
         Me.Panel1.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
         Me.Panel1.Controls.Add(Me.lblLength)
-        Me.Panel1.Controls.Add(Me.RadioButton6)
-        Me.Panel1.Controls.Add(Me.RadioButton5)
-        Me.Panel1.Controls.Add(Me.RadioButton7)
+        Me.Panel1.Controls.Add(Me.rbLengthKeep)
+        Me.Panel1.Controls.Add(Me.rbLengthFill)
+        Me.Panel1.Controls.Add(Me.rbLengthCorrect)
         Me.Panel1.FlowDirection = System.Windows.Forms.FlowDirection.TopDown
         Me.Panel1.Location = New System.Drawing.Point(3, 219)
         Me.Panel1.Margin = New System.Windows.Forms.Padding(3, 15, 3, 3)
@@ -104,43 +104,43 @@ Partial Class frmFileOptions
         Me.lblLength.TabIndex = 6
         Me.lblLength.Text = "Length"
         '
-        'RadioButton7
+        'rbLengthCorrect
         '
-        Me.RadioButton7.AutoSize = True
-        Me.RadioButton7.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.RadioButton7.Location = New System.Drawing.Point(15, 119)
-        Me.RadioButton7.Margin = New System.Windows.Forms.Padding(15, 3, 3, 3)
-        Me.RadioButton7.Name = "RadioButton7"
-        Me.RadioButton7.Size = New System.Drawing.Size(365, 22)
-        Me.RadioButton7.TabIndex = 11
-        Me.RadioButton7.Text = "Change the length value when it does not match the media file"
-        Me.RadioButton7.UseVisualStyleBackColor = True
+        Me.rbLengthCorrect.AutoSize = True
+        Me.rbLengthCorrect.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.rbLengthCorrect.Location = New System.Drawing.Point(15, 119)
+        Me.rbLengthCorrect.Margin = New System.Windows.Forms.Padding(15, 3, 3, 3)
+        Me.rbLengthCorrect.Name = "rbLengthCorrect"
+        Me.rbLengthCorrect.Size = New System.Drawing.Size(365, 22)
+        Me.rbLengthCorrect.TabIndex = 11
+        Me.rbLengthCorrect.Text = "Change the length value when it does not match the media file"
+        Me.rbLengthCorrect.UseVisualStyleBackColor = True
         '
-        'RadioButton5
+        'rbLengthFill
         '
-        Me.RadioButton5.AutoSize = True
-        Me.RadioButton5.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.RadioButton5.Location = New System.Drawing.Point(15, 91)
-        Me.RadioButton5.Margin = New System.Windows.Forms.Padding(15, 3, 3, 3)
-        Me.RadioButton5.Name = "RadioButton5"
-        Me.RadioButton5.Size = New System.Drawing.Size(262, 22)
-        Me.RadioButton5.TabIndex = 10
-        Me.RadioButton5.Text = "Populate the length value when it is blank"
-        Me.RadioButton5.UseVisualStyleBackColor = True
+        Me.rbLengthFill.AutoSize = True
+        Me.rbLengthFill.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.rbLengthFill.Location = New System.Drawing.Point(15, 91)
+        Me.rbLengthFill.Margin = New System.Windows.Forms.Padding(15, 3, 3, 3)
+        Me.rbLengthFill.Name = "rbLengthFill"
+        Me.rbLengthFill.Size = New System.Drawing.Size(262, 22)
+        Me.rbLengthFill.TabIndex = 10
+        Me.rbLengthFill.Text = "Populate the length value when it is blank"
+        Me.rbLengthFill.UseVisualStyleBackColor = True
         '
-        'RadioButton6
+        'rbLengthKeep
         '
-        Me.RadioButton6.AutoSize = True
-        Me.RadioButton6.Checked = True
-        Me.RadioButton6.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.RadioButton6.Location = New System.Drawing.Point(15, 63)
-        Me.RadioButton6.Margin = New System.Windows.Forms.Padding(15, 35, 3, 3)
-        Me.RadioButton6.Name = "RadioButton6"
-        Me.RadioButton6.Size = New System.Drawing.Size(209, 22)
-        Me.RadioButton6.TabIndex = 9
-        Me.RadioButton6.TabStop = True
-        Me.RadioButton6.Text = "Do not change the length value"
-        Me.RadioButton6.UseVisualStyleBackColor = True
+        Me.rbLengthKeep.AutoSize = True
+        Me.rbLengthKeep.Checked = True
+        Me.rbLengthKeep.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.rbLengthKeep.Location = New System.Drawing.Point(15, 63)
+        Me.rbLengthKeep.Margin = New System.Windows.Forms.Padding(15, 35, 3, 3)
+        Me.rbLengthKeep.Name = "rbLengthKeep"
+        Me.rbLengthKeep.Size = New System.Drawing.Size(209, 22)
+        Me.rbLengthKeep.TabIndex = 9
+        Me.rbLengthKeep.TabStop = True
+        Me.rbLengthKeep.Text = "Do not change the length value"
+        Me.rbLengthKeep.UseVisualStyleBackColor = True
         '
         'lblOffset
         '
@@ -159,8 +159,8 @@ Partial Class frmFileOptions
         Me.Panel3.AutoSize = True
         Me.Panel3.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
         Me.Panel3.Controls.Add(Me.lblEditor)
-        Me.Panel3.Controls.Add(Me.RadioButton1)
-        Me.Panel3.Controls.Add(Me.RadioButton2)
+        Me.Panel3.Controls.Add(Me.rbEditorLrcMaker)
+        Me.Panel3.Controls.Add(Me.rbEditorKeep)
         Me.Panel3.FlowDirection = System.Windows.Forms.FlowDirection.TopDown
         Me.Panel3.Location = New System.Drawing.Point(3, 37)
         Me.Panel3.Margin = New System.Windows.Forms.Padding(3, 3, 3, 15)
@@ -169,31 +169,31 @@ Partial Class frmFileOptions
         Me.Panel3.TabIndex = 2
         Me.Panel3.WrapContents = False
         '
-        'RadioButton2
+        'rbEditorKeep
         '
-        Me.RadioButton2.AutoSize = True
-        Me.RadioButton2.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.RadioButton2.Location = New System.Drawing.Point(15, 79)
-        Me.RadioButton2.Margin = New System.Windows.Forms.Padding(15, 3, 3, 3)
-        Me.RadioButton2.Name = "RadioButton2"
-        Me.RadioButton2.Size = New System.Drawing.Size(211, 22)
-        Me.RadioButton2.TabIndex = 4
-        Me.RadioButton2.Text = "Do not change the editor name"
-        Me.RadioButton2.UseVisualStyleBackColor = True
+        Me.rbEditorKeep.AutoSize = True
+        Me.rbEditorKeep.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.rbEditorKeep.Location = New System.Drawing.Point(15, 79)
+        Me.rbEditorKeep.Margin = New System.Windows.Forms.Padding(15, 3, 3, 3)
+        Me.rbEditorKeep.Name = "rbEditorKeep"
+        Me.rbEditorKeep.Size = New System.Drawing.Size(211, 22)
+        Me.rbEditorKeep.TabIndex = 4
+        Me.rbEditorKeep.Text = "Do not change the editor name"
+        Me.rbEditorKeep.UseVisualStyleBackColor = True
         '
-        'RadioButton1
+        'rbEditorLrcMaker
         '
-        Me.RadioButton1.AutoSize = True
-        Me.RadioButton1.Checked = True
-        Me.RadioButton1.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.RadioButton1.Location = New System.Drawing.Point(15, 51)
-        Me.RadioButton1.Margin = New System.Windows.Forms.Padding(15, 20, 3, 3)
-        Me.RadioButton1.Name = "RadioButton1"
-        Me.RadioButton1.Size = New System.Drawing.Size(244, 22)
-        Me.RadioButton1.TabIndex = 3
-        Me.RadioButton1.TabStop = True
-        Me.RadioButton1.Text = "Save ""LrcMaker"" as the editor name"
-        Me.RadioButton1.UseVisualStyleBackColor = True
+        Me.rbEditorLrcMaker.AutoSize = True
+        Me.rbEditorLrcMaker.Checked = True
+        Me.rbEditorLrcMaker.Font = New System.Drawing.Font("Calibri", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.rbEditorLrcMaker.Location = New System.Drawing.Point(15, 51)
+        Me.rbEditorLrcMaker.Margin = New System.Windows.Forms.Padding(15, 20, 3, 3)
+        Me.rbEditorLrcMaker.Name = "rbEditorLrcMaker"
+        Me.rbEditorLrcMaker.Size = New System.Drawing.Size(244, 22)
+        Me.rbEditorLrcMaker.TabIndex = 3
+        Me.rbEditorLrcMaker.TabStop = True
+        Me.rbEditorLrcMaker.Text = "Save ""LrcMaker"" as the editor name"
+        Me.rbEditorLrcMaker.UseVisualStyleBackColor = True
         '
         'lblEditor
         '
@@ -271,14 +271,14 @@ Partial Class frmFileOptions
     Friend WithEvents btCancel As Button
     Friend WithEvents btOK As Button
     Friend WithEvents Panel1 As FlowLayoutPanel
-    Friend WithEvents RadioButton7 As RadioButton
-    Friend WithEvents RadioButton5 As RadioButton
-    Friend WithEvents RadioButton6 As RadioButton
+    Friend WithEvents rbLengthCorrect As RadioButton
+    Friend WithEvents rbLengthFill As RadioButton
+    Friend WithEvents rbLengthKeep As RadioButton
     Friend WithEvents lblLength As Label
     Friend WithEvents lblOffset As Label
     Friend WithEvents Panel3 As FlowLayoutPanel
-    Friend WithEvents RadioButton2 As RadioButton
-    Friend WithEvents RadioButton1 As RadioButton
+    Friend WithEvents rbEditorKeep As RadioButton
+    Friend WithEvents rbEditorLrcMaker As RadioButton
     Friend WithEvents lblEditor As Label
     Friend WithEvents flpMain As FlowLayoutPanel
     Friend WithEvents flpButtons As FlowLayoutPanel

@@ -42,7 +42,7 @@ Partial Class frmMain
         Me.UltraTabPageControl1 = New Infragistics.Win.UltraWinTabControl.UltraTabPageControl()
         Me.txtHistory = New System.Windows.Forms.RichTextBox()
         Me.ToolStrip2 = New System.Windows.Forms.ToolStrip()
-        Me.ToolStripButton1 = New System.Windows.Forms.ToolStripButton()
+        Me.btClearHistory = New System.Windows.Forms.ToolStripButton()
         Me.UltraTabPageControl2 = New Infragistics.Win.UltraWinTabControl.UltraTabPageControl()
         Me.pnlMediaGraph = New System.Windows.Forms.Panel()
         Me.picGraph = New System.Windows.Forms.PictureBox()
@@ -132,7 +132,7 @@ Partial Class frmMain
         Me.mnuEditPreferences = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuSync = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuSyncAdjustTimes = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuOnline = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator6 = New System.Windows.Forms.ToolStripSeparator()
         Me.mnuOnlineGenerate = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuOnlineSubtitle = New System.Windows.Forms.ToolStripMenuItem()
@@ -223,7 +223,7 @@ Partial Class frmMain
         '
         Me.ToolStrip2.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
         Me.ToolStrip2.ImageScalingSize = New System.Drawing.Size(32, 32)
-        Me.ToolStrip2.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripButton1})
+        Me.ToolStrip2.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btClearHistory})
         Me.ToolStrip2.Location = New System.Drawing.Point(0, 0)
         Me.ToolStrip2.Name = "ToolStrip2"
         Me.ToolStrip2.Padding = New System.Windows.Forms.Padding(0, 0, 2, 0)
@@ -231,14 +231,14 @@ Partial Class frmMain
         Me.ToolStrip2.TabIndex = 6
         Me.ToolStrip2.Text = "ToolStrip2"
         '
-        'ToolStripButton1
+        'btClearHistory
         '
-        Me.ToolStripButton1.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
-        Me.ToolStripButton1.Image = CType(resources.GetObject("ToolStripButton1.Image"), System.Drawing.Image)
-        Me.ToolStripButton1.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.ToolStripButton1.Name = "ToolStripButton1"
-        Me.ToolStripButton1.Size = New System.Drawing.Size(79, 22)
-        Me.ToolStripButton1.Text = "Clear History"
+        Me.btClearHistory.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.btClearHistory.Image = CType(resources.GetObject("btClearHistory.Image"), System.Drawing.Image)
+        Me.btClearHistory.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.btClearHistory.Name = "btClearHistory"
+        Me.btClearHistory.Size = New System.Drawing.Size(79, 22)
+        Me.btClearHistory.Text = "Clear History"
         '
         'UltraTabPageControl2
         '
@@ -973,7 +973,7 @@ Partial Class frmMain
         '
         'MenuStrip1
         '
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.EditToolStripMenuItem, Me.mnuSync, Me.ToolStripMenuItem1, Me.mnuLanguage, Me.mnuWindow, Me.mnuHelp})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.EditToolStripMenuItem, Me.mnuSync, Me.mnuOnline, Me.mnuLanguage, Me.mnuWindow, Me.mnuHelp})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Padding = New System.Windows.Forms.Padding(3, 1, 0, 1)
@@ -1120,12 +1120,12 @@ Partial Class frmMain
         Me.mnuSyncAdjustTimes.Size = New System.Drawing.Size(169, 22)
         Me.mnuSyncAdjustTimes.Text = "Adjust All Times..."
         '
-        'ToolStripMenuItem1
+        'mnuOnline
         '
-        Me.ToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripSeparator6, Me.mnuOnlineGenerate, Me.mnuOnlineSubtitle})
-        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
-        Me.ToolStripMenuItem1.Size = New System.Drawing.Size(54, 22)
-        Me.ToolStripMenuItem1.Text = "Online"
+        Me.mnuOnline.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripSeparator6, Me.mnuOnlineGenerate, Me.mnuOnlineSubtitle})
+        Me.mnuOnline.Name = "mnuOnline"
+        Me.mnuOnline.Size = New System.Drawing.Size(54, 22)
+        Me.mnuOnline.Text = "Online"
         '
         'ToolStripSeparator6
         '

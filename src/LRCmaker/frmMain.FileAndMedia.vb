@@ -584,7 +584,7 @@ Partial Public Class frmMain
         iGridLines.Rows.Clear()
     End Sub
 
-    Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
+    Private Sub btClearHistory_Click(sender As Object, e As EventArgs) Handles btClearHistory.Click
         txtHistory.Clear()
     End Sub
 

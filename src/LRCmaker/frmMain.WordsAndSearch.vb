@@ -312,7 +312,7 @@ Partial Public Class frmMain
         Dim searchDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "search")
         If Not Directory.Exists(searchDir) Then Exit Sub
 
-        Dim m = ToolStripMenuItem1
+        Dim m = mnuOnline
         ' Find the separator index
         Dim insertIdx As Integer = 0
         For i As Integer = 0 To m.DropDownItems.Count - 1

@@ -185,7 +185,7 @@ Partial Public Class frmMain
     Friend WithEvents mnuSyncAdjustTimes As ToolStripMenuItem
     Friend WithEvents lblPosition As Label
     Friend WithEvents pnlOutput As Panel
-    Friend WithEvents ToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents mnuOnline As ToolStripMenuItem
     Friend WithEvents ToolStripSeparator6 As ToolStripSeparator
     Friend WithEvents mnuOnlineGenerate As ToolStripMenuItem
     Friend WithEvents mnuOnlineSubtitle As ToolStripMenuItem

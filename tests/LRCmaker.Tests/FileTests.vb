@@ -66,8 +66,8 @@ Public Class FileTests
             Try
                 WhenDialogShows(Of frmFileOptions)(
                     Sub(d)
-                        d.RadioButton2.Checked = True
-                        d.RadioButton7.Checked = True
+                        d.rbEditorKeep.Checked = True
+                        d.rbLengthCorrect.Checked = True
                         d.btOK.PerformClick()
                     End Sub)
                 myForm.mnuFileOptions.PerformClick()

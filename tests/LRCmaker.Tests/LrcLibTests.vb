@@ -43,7 +43,7 @@ Public Class LrcLibTests
     <Fact>
     Public Sub OnlineMenuSearchLoadsThePickedLyrics()
         Using myForm = StartWithSample(True)
-            Dim myItem = myForm.ToolStripMenuItem1.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(i) TypeOf i.Tag Is LRCmaker.ILrcSearchPlugin)
+            Dim myItem = myForm.mnuOnline.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(i) TypeOf i.Tag Is LRCmaker.ILrcSearchPlugin)
             Dim sStatus As New List(Of String)
             Dim Pick = Sub(title As String)
                            WhenDialogShows(Function(f) f.Name = "frmLrcLibSearch",
