@@ -25,8 +25,7 @@ Public Class clsINI
 
     Public Function GetString(ByVal Section As String, ByVal Key As String, ByVal [Default] As String) _
     As String
-        Dim strRet As String = ""
-        strRet = [Default]
+        Dim strRet As String = [Default]
         If (sdSettings.ContainsKey(Section & "/" & Key)) Then
             strRet = sdSettings.Item(Section & "/" & Key)
         End If
@@ -35,8 +34,7 @@ Public Class clsINI
 
     Public Function GetInteger(ByVal Section As String, ByVal Key As String, ByVal [Default] As Integer) _
        As Integer
-        Dim iRet As Integer = 0
-        iRet = [Default]
+        Dim iRet As Integer = [Default]
         If (sdSettings.ContainsKey(Section & "/" & Key)) Then
             ' TryParse sets iRet to 0 when it fails, so the default has to be restored afterwards.
             If Not (Int32.TryParse(sdSettings.Item(Section & "/" & Key), iRet)) Then
@@ -48,8 +46,7 @@ Public Class clsINI
 
     Public Function GetBoolean(ByVal Section As String, ByVal Key As String, ByVal [Default] As Boolean) _
           As Boolean
-        Dim bRet As Boolean = False
-        bRet = [Default]
+        Dim bRet As Boolean = [Default]
         If (sdSettings.ContainsKey(Section & "/" & Key)) Then
             ' Boolean.TryParse ignores case and accepts the "True"/"False" text that WriteBoolean
             ' stores.
@@ -96,11 +93,11 @@ Public Class clsINI
             ' False overwrites the whole file. Any error while writing is caught and ignored, so
             ' the caller is never told that the save failed.
             Using srOutFile As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(strFilename, False)
-                For Each [set] As KeyValuePair(Of String, String) In sdSettings
-                    Dim [split] As String() = [set].Key.Split("/"c)
-                    strSect = [split](0)
-                    strKey = [split](1)
-                    strValue = [set].Value
+                For Each entry As KeyValuePair(Of String, String) In sdSettings
+                    Dim parts As String() = entry.Key.Split("/"c)
+                    strSect = parts(0)
+                    strKey = parts(1)
+                    strValue = entry.Value
 
                     ' The blank line goes only before the second and later headers, so the file
                     ' does not start with an empty line.
@@ -124,7 +121,6 @@ Public Class clsINI
             Try
                 Using srReadFile As StreamReader = My.Computer.FileSystem.OpenTextFileReader(strFilename)
                     Dim s As String = Nothing
-                    Dim nLine As Integer = 0
                     Dim strCurrentSection As String = ""
                     Dim strKey As String = ""
                     Dim strValue As String = ""
@@ -135,11 +131,9 @@ Public Class clsINI
                         ' section "".
                         If (s.StartsWith("[")) Then
                             strCurrentSection = DoCleanSectionName(s)
-                            nLine += 1
                         ElseIf (String.IsNullOrEmpty(s)) Then
                             ' Do nothing as blank line
                         Else
-                            nLine += 1
                             ' The split is at the first "=", so a value may itself contain "=".
                             ' Keys and values are not trimmed, and lines without "=" are skipped.
                             iEqualPos = s.IndexOf("=")

@@ -8,21 +8,20 @@ Public Class clsPreviewFile
     ''' test ignores case.
     ''' </summary>
     Sub New(target As String)
-        Dim _target As String
-        _target = target.ToLower
-        If _target.EndsWith(".mp3") OrElse _target.EndsWith(".m4a") OrElse _target.EndsWith(".flac") Then
+        Dim lowerTarget As String = target.ToLower
+        If lowerTarget.EndsWith(".mp3") OrElse lowerTarget.EndsWith(".m4a") OrElse lowerTarget.EndsWith(".flac") Then
             _AudioFullPath = target
-            _LyricsFullPath = CStr(ChangeExt(target, "lrc"))
+            _LyricsFullPath = ChangeExt(target, "lrc")
             _AudioFound = CheckFile(_AudioFullPath)
             _LyricsFound = CheckFile(_LyricsFullPath)
-        ElseIf _target.EndsWith(".lrc") Then
+        ElseIf lowerTarget.EndsWith(".lrc") Then
             _LyricsFullPath = target
             Dim ExtensionList = {".mp3", ".m4a", ".flac"}
             _AudioFound = False
             ' The extensions are tried in this order and the first existing file wins. If none
             ' exists, AudioPath keeps the last candidate (.flac) and _AudioFound stays False.
             For Each Ext In ExtensionList
-                _AudioFullPath = CStr(ChangeExt(target, Ext.TrimStart("."c)))
+                _AudioFullPath = ChangeExt(target, Ext.TrimStart("."c))
                 If CheckFile(_AudioFullPath) Then
                     _AudioFound = True
                     Exit For
@@ -44,7 +43,7 @@ Public Class clsPreviewFile
             Return False
         End If
     End Function
-    Private Function ChangeExt(path As String, newExt As String)
+    Private Function ChangeExt(path As String, newExt As String) As String
         Return IO.Path.ChangeExtension(path, newExt)
     End Function
     Public Property LyricsPath As String

@@ -1,20 +1,10 @@
 Imports System.ComponentModel
 Imports System.IO
-Imports System.Net.Security
-Imports System.Runtime.CompilerServices
-Imports System.Runtime.InteropServices
-Imports System.Security.AccessControl
-Imports System.Threading.Thread
-Imports System.Xml.Serialization
 Imports PVS.MediaPlayer
 Imports TenTec.Windows.iGridLib
-Imports System.Drawing.Drawing2D
-Imports PVS.MediaPlayer.Player
 
 Partial Public Class frmMain
 	Inherits System.Windows.Forms.Form
-
-	'---Properties
 
 #Region "Lyrics Synchronization with Audio Playback"
 	'----------------------------------------------------------------------
@@ -22,7 +12,7 @@ Partial Public Class frmMain
 	'----------------------------------------------------------------------
 	Private WithEvents iGridWords As TenTec.Windows.iGridLib.iGrid
 
-	Private Function FindHotLyrics()
+	Private Function FindHotLyrics() As Integer
 		Dim bFound As Boolean = False
 		Dim iFind As Integer = -1
 		If _HotLine > -1 Then
@@ -106,7 +96,7 @@ Partial Public Class frmMain
 			If _HotLine > -1 Then
 				ApplyRowStyle(_HotLine, False)
 			End If
-			_hotLine = FindHotLyrics()
+			_HotLine = FindHotLyrics()
 		End If
 	End Sub
 	Private Sub chkAutoSync_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkAutoSync.CheckedChanged
@@ -245,9 +235,7 @@ Partial Public Class frmMain
 	End Sub
 
 	Private Sub cbMediaSpeed_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cbMediaSpeed.SelectedIndexChanged
-		Dim myItem As Object
-		myItem = cbMediaSpeed.SelectedItem
-		Select Case myItem
+		Select Case cbMediaSpeed.SelectedItem
 			Case "200%"
 				dMediaPlaybackSpeed = 2
 			Case "150%"
@@ -310,19 +298,19 @@ Partial Public Class frmMain
 					End If
 					'END 2021-10-23
 
-					If _hotLine = iGridLyrics.CurRow.Index Then
-						Dim valuest As String = myNewText
+					If _HotLine = iGridLyrics.CurRow.Index Then
+						Dim sPreviewText As String = myNewText
 						' Line breaks and rules are turned into self-closing tags so the preview's
 						' markup stays well-formed. The plain text goes to the input box
 						' unchanged.
-						valuest = valuest.Replace("<br>", "<br />")
-						valuest = valuest.Replace("<br/>", "<br />")
-						valuest = valuest.Replace("<BR>", "<BR />")
-						valuest = valuest.Replace("<BR/>", "<BR />")
+						sPreviewText = sPreviewText.Replace("<br>", "<br />")
+						sPreviewText = sPreviewText.Replace("<br/>", "<br />")
+						sPreviewText = sPreviewText.Replace("<BR>", "<BR />")
+						sPreviewText = sPreviewText.Replace("<BR/>", "<BR />")
 
-						valuest = valuest.Replace("<hr>", "<hr/>")
-						valuest = valuest.Replace("<HR>", "<HR/>")
-						ultraLyricPreview.Value = valuest
+						sPreviewText = sPreviewText.Replace("<hr>", "<hr/>")
+						sPreviewText = sPreviewText.Replace("<HR>", "<HR/>")
+						ultraLyricPreview.Value = sPreviewText
 						txtInput.Text = myNewText
 					End If
 
@@ -612,7 +600,7 @@ Partial Public Class frmMain
 		Using myDialog As New frmAdjustTimes
 			' The dialog calls OnAdjustTimes back and is told whether any rows are selected.
 			myDialog.Initialize(AddressOf OnAdjustTimes, iGridLyrics.SelectedRows.Count > 0)
-			Dim myResult = myDialog.ShowDialog(Me)
+			myDialog.ShowDialog(Me)
 		End Using
 	End Sub
 
@@ -703,7 +691,7 @@ Partial Public Class frmMain
 				If value Then
 					' Switching TO enhanced mode from standard mode
 					_IsEnhancedMode = True
-					IGridWords.Visible = True
+					iGridWords.Visible = True
 					pnlInput.Visible = False
 
 					' Update the tab button text
@@ -742,7 +730,7 @@ Partial Public Class frmMain
 
 					' Switch to standard mode
 					_IsEnhancedMode = False
-					IGridWords.Visible = False
+					iGridWords.Visible = False
 					pnlInput.Visible = True
 
 					ultraTabs4.Tabs(0).Text = "Lyrics - LRC"
@@ -753,9 +741,9 @@ Partial Public Class frmMain
 
 
 	Private Sub PrepareWordGrid()
-		' Initialize the IGridWords component
+		' Initialize the iGridWords component
 
-		With IGridWords
+		With iGridWords
 			' The word grid starts hidden and becomes visible only when the property enables
 			' enhanced mode.
 			.Dock = DockStyle.Fill
@@ -767,36 +755,36 @@ Partial Public Class frmMain
 
 			' Define columns
 			' Clear all columns (keys and text)
-			IGridWords.Cols.Clear()
+			iGridWords.Cols.Clear()
 
 			' Re-add needed columns with consistent styling
-			Dim index As iGCol = IGridWords.Cols.Add()
-			index.Key = "WordIndex"
-			index.Text = "#"
-			index.Width = 30
-			index.CellStyle.TextAlign = iGContentAlignment.MiddleCenter
+			Dim indexCol As iGCol = iGridWords.Cols.Add()
+			indexCol.Key = "WordIndex"
+			indexCol.Text = "#"
+			indexCol.Width = 30
+			indexCol.CellStyle.TextAlign = iGContentAlignment.MiddleCenter
 
 
-			Dim wordCol As iGCol = IGridWords.Cols.Add()
+			Dim wordCol As iGCol = iGridWords.Cols.Add()
 			wordCol.Key = "Word"
 			wordCol.Text = "Word"
 			wordCol.Width = 150
 			wordCol.CellStyle.TextAlign = iGContentAlignment.MiddleLeft
 
-			Dim startCol As iGCol = IGridWords.Cols.Add()
+			Dim startCol As iGCol = iGridWords.Cols.Add()
 			startCol.Key = "WordStart"
 			startCol.Text = "Start"
 			startCol.Width = 70
 			startCol.CellStyle.TextAlign = iGContentAlignment.MiddleCenter
 
-			Dim endCol As iGCol = IGridWords.Cols.Add()
+			Dim endCol As iGCol = iGridWords.Cols.Add()
 			endCol.Key = "WordEnd"
 			endCol.Text = "End"
 			endCol.Width = 70
 			endCol.CellStyle.TextAlign = iGContentAlignment.MiddleCenter
 
-			pnlLyricsCommands.Controls.Add(IGridWords)
-			IGridWords.BringToFront()
+			pnlLyricsCommands.Controls.Add(iGridWords)
+			iGridWords.BringToFront()
 		End With
 	End Sub
 	''' <summary>
@@ -812,7 +800,7 @@ Partial Public Class frmMain
 		'  IGRIDLYRICS DOES NOT NEED THIS BLOCK OF CODE
 		If _IsEnhancedMode Then
 
-			' 1. LINE 0 HEADER SENTINEL: Captures the start of the line.
+			' LINE 0 HEADER SENTINEL: Captures the start of the line.
 			Dim lineNumber As Integer = lineIndex + 1
 
 			' Row "N-0" marks the line start, and word rows follow as "N-1", "N-2" and so on. For
@@ -853,46 +841,44 @@ Partial Public Class frmMain
 						' The text is split on single spaces, and empty pieces from repeated
 						' spaces are skipped.
 						Dim words() As String = lyricsText.Split(" "c)
-						Dim nrow As New List(Of WordTimestamp)
-						Dim wordIdx As Integer = 0
+						Dim newWords As New List(Of WordTimestamp)
 
 						For i As Integer = 0 To words.Length - 1
 							If Not String.IsNullOrEmpty(words(i).Trim()) Then
-								wordIdx += 1
 								' New words get 0 ms times, which the grid shows as blank.
 								Dim wordData As New WordTimestamp(words(i).Trim(), 0, 0)
-								nrow.Add(wordData)
+								newWords.Add(wordData)
 							End If
 						Next
 
 						' Add word rows with sentinel protection
-						For i As Integer = 0 To nrow.Count - 1
+						For i As Integer = 0 To newWords.Count - 1
 							Dim wr As iGRow = iGridWords.Rows.Add()
 							wr.Cells("WordIndex").Value = lineNumber.ToString & "-" & (i + 1).ToString
-							wr.Cells("Word").Value = nrow(i).Word
+							wr.Cells("Word").Value = newWords(i).Word
 							wr.Cells("WordStart").Value = ""
 
 							' TRAILING SENTINEL PROTECTION: Only the last word gets the line_end value.
 							Dim endStr As String = ""
-							If i = nrow.Count - 1 AndAlso lineEnd > 0 Then
+							If i = newWords.Count - 1 AndAlso lineEnd > 0 Then
 								endStr = FormatLrcTime(lineEnd)
 							End If
 							wr.Cells("WordEnd").Value = endStr
 						Next
 
 						' Store the word list for future use
-						_WordTimestamps(lineIndex) = nrow
+						_WordTimestamps(lineIndex) = newWords
 					End If
 				End If
 			End If
 
 			' Force header sentinel time
-			If IGridWords.Rows.Count = 1 AndAlso lineEnd > 0 Then
+			If iGridWords.Rows.Count = 1 AndAlso lineEnd > 0 Then
 				r.Cells("WordEnd").Value = FormatLrcTime(lineEnd)
 			End If
 
 			' Ensure the word grid is visible
-			IGridWords.BringToFront()
+			iGridWords.BringToFront()
 		End If
 
 	End Sub

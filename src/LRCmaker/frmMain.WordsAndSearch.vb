@@ -4,24 +4,20 @@ Imports System.Text
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ' Enhanced LRC: word-level timestamps
-
-    ' Hover tooltip for meta label
-
     Private WithEvents mnuRawPaste As System.Windows.Forms.ToolStripMenuItem
     Private WithEvents mnuRawPastePlain As System.Windows.Forms.ToolStripMenuItem
 
     ' Handle in-place word timestamp edits from iGridWords
     Private Sub iGridWords_AfterCommitEdit(sender As Object, e As TenTec.Windows.iGridLib.iGAfterCommitEditEventArgs) Handles iGridWords.AfterCommitEdit
         Dim r As TenTec.Windows.iGridLib.iGRow = iGridWords.Rows(e.RowIndex)
-        Dim ck As String = iGridWords.Cols(e.ColIndex).Key
+        Dim colKey As String = iGridWords.Cols(e.ColIndex).Key
 
-        If ck = "WordStart" OrElse ck = "WordEnd" OrElse ck = "Word" Then
+        If colKey = "WordStart" OrElse colKey = "WordEnd" OrElse colKey = "Word" Then
             ' WordIndex holds "line-word", both 1-based. A word part of 0 marks the line's own
             ' row. Any other shape is ignored and leaves the edit unsynced.
-            Dim wiParts() As String = r.Cells("WordIndex").Value.ToString().Split("-"c)
+            Dim indexParts() As String = r.Cells("WordIndex").Value.ToString().Split("-"c)
             Dim lineIdx As Integer, wordIdx As Integer
-            If wiParts.Length = 2 AndAlso Integer.TryParse(wiParts(0), lineIdx) AndAlso Integer.TryParse(wiParts(1), wordIdx) Then
+            If indexParts.Length = 2 AndAlso Integer.TryParse(indexParts(0), lineIdx) AndAlso Integer.TryParse(indexParts(1), wordIdx) Then
                 Dim lineIdx0 As Integer = lineIdx - 1
                 Dim wordIdx0 As Integer = wordIdx - 1
 
@@ -31,7 +27,7 @@ Partial Public Class frmMain
 
                 If wordIdx0 = -1 Then
                     ' Edited the LRC timestamp — find the lyrics row and sync
-                    If ck = "WordStart" Then
+                    If colKey = "WordStart" Then
                         Dim newTimeMS As Integer = modCommon.ParseLrcTimeInput(Convert.ToString(r.Cells(e.ColIndex).Value))
                         Dim lyricRow As TenTec.Windows.iGridLib.iGRow = Nothing
                         For Each li As TenTec.Windows.iGridLib.iGRow In iGridLyrics.Rows
@@ -58,7 +54,7 @@ Partial Public Class frmMain
                         bDirtyFile = True
                         Me.Text = MyCaption()
                         Exit Sub
-                    ElseIf ck = "WordEnd" Then
+                    ElseIf colKey = "WordEnd" Then
                         Dim newEndTime As Integer = modCommon.ParseLrcTimeInput(Convert.ToString(r.Cells(e.ColIndex).Value))
                         Dim lyricRow As TenTec.Windows.iGridLib.iGRow = Nothing
                         For Each li As TenTec.Windows.iGridLib.iGRow In iGridLyrics.Rows
@@ -91,14 +87,14 @@ Partial Public Class frmMain
                     ' unchanged.
                     If wordIdx0 < words.Count Then
                         Dim w As WordTimestamp = words(wordIdx0)
-                        If ck = "Word" Then
+                        If colKey = "Word" Then
                             w.Word = Convert.ToString(r.Cells(e.ColIndex).Value)
-                        ElseIf ck = "WordStart" Then
+                        ElseIf colKey = "WordStart" Then
                             Dim newTimeMS As Integer = modCommon.ParseLrcTimeInput(Convert.ToString(r.Cells(e.ColIndex).Value))
                             w.StartTimeMs = newTimeMS
                             r.Cells(e.ColIndex).Value = If(newTimeMS > 0, modCommon.FormatLrcTime(newTimeMS), "")
                             AddHistory("Changed start time for word: " & w.Word)
-                        ElseIf ck = "WordEnd" Then
+                        ElseIf colKey = "WordEnd" Then
                             Dim newEndTime As Integer = modCommon.ParseLrcTimeInput(Convert.ToString(r.Cells(e.ColIndex).Value))
                             w.EndTimeMs = newEndTime
                             r.Cells(e.ColIndex).Value = If(newEndTime > 0, modCommon.FormatLrcTime(newEndTime), "")
@@ -191,12 +187,12 @@ Partial Public Class frmMain
 
         If _WordTimestamps.ContainsKey(lineIndex) Then
             ' Word highlight color depends on the preview color mode
-            Dim colorDarkWord As String = sPreviewColorLightWord
+            Dim wordColor As String = sPreviewColorLightWord
             Select Case iPreviewColorMode
                 Case 2 ' Dark
-                    colorDarkWord = sPreviewColorDarkWord
+                    wordColor = sPreviewColorDarkWord
                 Case 3 ' Custom
-                    colorDarkWord = sPreviewColorCustomWord
+                    wordColor = sPreviewColorCustomWord
             End Select
 
             Dim words As List(Of WordTimestamp) = _WordTimestamps(lineIndex)
@@ -222,22 +218,22 @@ Partial Public Class frmMain
                 ' coloured).
                 If w.StartTimeMs > 0 Then
                     ' Build full string with highlighting up to and including this word position i
-                    Dim sbFull As String = ""
+                    Dim highlighted As String = ""
                     For j = 0 To words.Count - 1
                         If j <= i Then
                             ' Words from start up to and including current word: apply color
-                            sbFull &= $"<span style=""color:{colorDarkWord};"">{words(j).Word}</span>"
+                            highlighted &= $"<span style=""color:{wordColor};"">{words(j).Word}</span>"
                         Else
                             ' Remaining words after current position: no highlight
-                            sbFull &= words(j).Word
+                            highlighted &= words(j).Word
                         End If
                         ' Add space between words
                         If j < words.Count - 1 AndAlso Not words(j).Word.EndsWith(" ") Then
-                            sbFull &= " "
+                            highlighted &= " "
                         End If
                     Next
 
-                    _EnhancedPreviewStates.Add(New KeyValuePair(Of Integer, String)(CInt(w.StartTimeMs), sbFull))
+                    _EnhancedPreviewStates.Add(New KeyValuePair(Of Integer, String)(CInt(w.StartTimeMs), highlighted))
                 End If
             Next
         End If
@@ -312,18 +308,16 @@ Partial Public Class frmMain
         Dim searchDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "search")
         If Not Directory.Exists(searchDir) Then Exit Sub
 
-        Dim m = mnuOnline
         ' Find the separator index
         Dim insertIdx As Integer = 0
-        For i As Integer = 0 To m.DropDownItems.Count - 1
-            If TypeOf m.DropDownItems(i) Is ToolStripSeparator Then
+        For i As Integer = 0 To mnuOnline.DropDownItems.Count - 1
+            If TypeOf mnuOnline.DropDownItems(i) Is ToolStripSeparator Then
                 insertIdx = i
                 Exit For
             End If
         Next
 
         ' Load each plugin DLL and insert menu items
-        Dim count As Integer = 0
         For Each dllPath As String In Directory.GetFiles(searchDir, "*.dll")
             ' Each DLL is tried on its own, so a bad file does not stop the rest. A failure part
             ' way through a DLL keeps items already added from it.
@@ -337,9 +331,8 @@ Partial Public Class frmMain
                         Dim item As New ToolStripMenuItem(plugin.MenuText)
                         item.Tag = plugin
                         AddHandler item.Click, AddressOf OnSearchPluginClick
-                        m.DropDownItems.Insert(insertIdx, item)
+                        mnuOnline.DropDownItems.Insert(insertIdx, item)
                         insertIdx += 1
-                        count += 1
                         AddHistory("Loaded module " & plugin.MenuText)
                     End If
                 Next

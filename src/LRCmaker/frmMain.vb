@@ -1,14 +1,4 @@
-Imports System.Threading
-Imports Infragistics
-Imports Infragistics.Win.FormattedLinkLabel
-Imports Infragistics.Win.Misc
-Imports Infragistics.Win.UltraWinEditors
-Imports Infragistics.Win.UltraWinTabControl
-Imports LRCmaker.Enums
-Imports LRCmaker.My.Resources
 Imports PVS.MediaPlayer
-Imports TenTec.Windows.iGridLib
-Imports Timer = System.Windows.Forms.Timer
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class frmMain

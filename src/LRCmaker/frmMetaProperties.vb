@@ -21,10 +21,10 @@ Public Class frmMetaProperties
             ' property after the change.
             Dim PropList As String() = {"Title", "Artist", "Album", "Author", "Version", "Editor", "Offset", "Length", "File Created", "File Last Modified"}
             For Each prop As String In PropList
-                Dim RowX As iGRow = .Rows.Add
-                RowX.Cells("Property").Value = prop
+                Dim myRow As iGRow = .Rows.Add
+                myRow.Cells("Property").Value = prop
                 ' Each value starts as an empty string, so an unset property reads back as "".
-                RowX.Cells("Value").Value = ""
+                myRow.Cells("Value").Value = ""
             Next
             ' Only the last two rows, the file dates, are locked; this relies on them staying at
             ' the end of PropList.

@@ -86,7 +86,7 @@ Public Class lrcFile
     ''' </summary>
     Public Property Length() As Object
         Get
-            Return CObj(_Length)
+            Return _Length
         End Get
         Set(value As Object)
             _Length = CStr(value)
@@ -135,7 +135,7 @@ Public Class lrcFile
     ''' <summary>
     ''' Strips time tags one at a time until none is left, e.g. "[00:01.00][00:05.00]Hi" gives "Hi".
     ''' </summary>
-    Private Shadows Function ReadCleanText(input As String) As String
+    Private Function ReadCleanText(input As String) As String
         While regexTime.IsMatch(input)
             Dim match = regexTime.Match(input)
             input = match.Groups(2).Value.Trim
@@ -147,7 +147,7 @@ Public Class lrcFile
     ''' Adds one event for the first time tag of the line. Any exception, such as a time
     ''' TimeSpan.Parse rejects, drops that tag silently.
     ''' </summary>
-    Private Shadows Sub ReadRaw(input As String)    'subroutin
+    Private Sub ReadRaw(input As String)
         Try
             Dim matchSync = regexTime.Match(input)
             If input.StartsWith("[") AndAlso matchSync.Success Then
@@ -167,11 +167,11 @@ Public Class lrcFile
                         ' Splitting hours off the minutes makes TimeSpan read mm:ss.ff, also past an
                         ' hour, e.g. "61:10.80" becomes "1:1:10.80", 3670800 ms; a tag without a
                         ' fraction gets ".00".
-                        Dim divnTime = (mn \ 60) & ":" & (mn Mod 60) & matchTime.Substring(matchTime.IndexOf(":"c))
+                        Dim timeWithHours = (mn \ 60) & ":" & (mn Mod 60) & matchTime.Substring(matchTime.IndexOf(":"c))
                         If (timeStringComponents.Length = 2) Then
-                            divnTime &= ".00"
+                            timeWithHours &= ".00"
                         End If
-                        Dim msStart As Double = TimeSpan.Parse(divnTime).TotalMilliseconds
+                        Dim msStart As Double = TimeSpan.Parse(timeWithHours).TotalMilliseconds
                         Dim iMS As Long = CLng(msStart)
                         ' Every tag of a multi-tag line gets the same text, with all tags removed.
                         cleanLine = ReadCleanText(cleanLine)
@@ -219,14 +219,14 @@ Public Class lrcFile
                 Return
             End Try
 
-            For Each strLine1 In Me.RawLyricsLines
+            For Each rawLine In Me.RawLyricsLines
                 ' Each pass records the first remaining tag, then drops it so the next tag comes
                 ' first.
-                While regexTime.IsMatch(strLine1)
-                    ReadRaw(strLine1)
+                While regexTime.IsMatch(rawLine)
+                    ReadRaw(rawLine)
                     ' get the rest of the line
-                    Dim match = regexTime.Match(strLine1)
-                    strLine1 = match.Groups(2).Value.Trim
+                    Dim match = regexTime.Match(rawLine)
+                    rawLine = match.Groups(2).Value.Trim
                 End While
             Next
             _Index = 0
@@ -238,9 +238,8 @@ Public Class lrcFile
             For i = 0 To eventsCount - 1
                 _Index += 1
                 LyricsEventCatalog.Items(i)._Index = Me._Index
-                Dim nextIndex = i + 1
                 If i < eventsCount - 1 Then
-                    LyricsEventCatalog.Items(i).EndTimeMs = LyricsEventCatalog.Items(nextIndex).StartTimeMs
+                    LyricsEventCatalog.Items(i).EndTimeMs = LyricsEventCatalog.Items(i + 1).StartTimeMs
                 End If
             Next
 

@@ -70,7 +70,7 @@ Public Class lrcTimeline
     End Property
     Public Property Length() As Object
         Get
-            Return CObj(_Length)
+            Return _Length
         End Get
         Set(value As Object)
             _Length = CStr(value)
@@ -131,8 +131,6 @@ Public Class lrcTimeline
             ' and for a repeated time the first text wins, so the rest of the file still loads.
             Dim tsEventTime As TimeSpan
             If match.Success AndAlso TimeSpan.TryParse("00:" & match.Groups(1).Value, tsEventTime) Then
-                ' read time from match
-                Dim sEventTime As String = match.Groups.Item(1).ToString
                 ' convert from minutess and seconds to seconds only
 
                 Dim dEventTime As Double = tsEventTime.TotalSeconds
